@@ -158,7 +158,7 @@ Public Class Form1
             ComboBox_Arkusz.Text = JK_Rejestry.Rejestr_Odczytaj_DopiszJakNieMa("Ostatnio używany arkusz")
         Else
             Button_Zapisz.Enabled = False
-            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania" & "pliku!")
+            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania " & "pliku!")
         End If
     End Sub
 
@@ -195,7 +195,7 @@ Public Class Form1
 
         Else
             Button_Zapisz.Enabled = False
-            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania" & "pliku!")
+            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania " & "pliku!")
         End If
 
 

@@ -76,6 +76,7 @@ Public Module GenerujDokumenty
                 Dim Kolumna As String = Rejestr_Odczytaj("Mapowanie kolumn nagłówka Nr zamowienia klientai", False).ToString.Trim
 
 
+                ExcelApp.xlapp.Sheets(SheetIndex).Select()
                 'Przejście do właściwej komórki
                 ExcelApp.xlcell = ExcelApp.xlapp.ActiveSheet.Range(Nr_Kolumna).Columns
                 Dim i_kolumna As Integer = 1
@@ -324,6 +325,7 @@ Public Module GenerujDokumenty
 
                         ' & "" makes a missing description an empty string before upper-casing.
                         Faktura.Uwagi = (dokument.Opis & "").ToUpper.Trim
+                        Faktura.TypNB = dokument.Typ_NB
 
                         'POBIERANIE ATRYBUTÓW DOKUMENTU
                         JK_OPT_Dodaj_Atrybuty_Do_Obiektu_HA(Faktura, JK_OPT_Dodaj_Atrybut_Do_Obiektu_HA_Enum_TypObiektu.Dokument, Zakladaj_wiele_atrybutow, dokument.Atrybuty, Form1, True)

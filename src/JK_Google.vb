@@ -324,7 +324,7 @@ Public Module JK_Google
     Public Sub Update(_Sheets_OAuth2_Token As Sheets_OAuth2_Token_Class)
 
         Dim json As New Chilkat.JsonObject
-        Dim success As Boolean = json.Load(_Sheets_OAuth2_Token.Wynik_AccessToken)
+        Dim success As Boolean = json.Load(_Sheets_OAuth2_Token.Wynik_AccessTokenResponse)
 
         If (json.HasMember("access_token") = False) Then
             Debug.WriteLine("No access token found.")
