@@ -17,7 +17,7 @@ Public Class Testy_Google
                         Assert.Contains(Application.OpenForms.OfType(Of Form_Komunikat), Function(k) k.Visible And Not k.Modal)
                         Dim Dokumenty = GenerujDokumenty._DokumentyHA.Dokumenty_HA
                         Assert.Equal({"ZAM/001", "ZAM/002", "ZAM/004"}, Dokumenty.Select(Function(d) d.Numer_Pelny))
-                        Assert.Equal(3, Program.DGV.Rows.Count)
+                        Assert.Equal({"ZAM/001", "ZAM/002", "ZAM/004"}, Program.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("Numer_Pelny").FormattedValue))
                         Assert.Equal("KLIENT1 ODBIORCA1 EUR 2026-12-20 Netto", String.Join(" ", Dokumenty(0).Platnik.Kod, Dokumenty(0).Odbiorca.Kod, Dokumenty(0).Waluta, Dokumenty(0).Data_Operacji.ToString("yyyy-MM-dd"), Dokumenty(0).Typ_NB))
                         ' By weight (price per kg, total kg), rounded away from zero; the services follow their item in
                         ' the fixed order; attributes only for the mapped columns present.

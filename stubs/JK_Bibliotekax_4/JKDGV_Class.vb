@@ -24,11 +24,12 @@ Public Class JKDGV_Class
     Public DataSource_Type As DataSource_Type_Enum
     Public Menu_DGV As ContextMenuStrip
     Public Dane As Object
+    Private Dopasuj_Wiersze As Boolean
 
     ''' <summary>
     ''' Parameters that take Object are accepted for the caller's sake and not used. Menu_Kontekstowe
     ''' gives the grid a menu that switches editing on the grid; Autorozmiar_Kolumn sizes columns to
-    ''' their content; Wysokosc_Wiersza &gt; 0 sets the row height; Dane, when a list, is bound at once.
+    ''' their content; Wysokosc_Wiersza &gt; 0 sets the row height, -1 fits it to the text; Dane, when a list, is bound at once.
     ''' </summary>
     Public Sub New(DGV As DataGridView, Kolumny As Kolumny_Class,
                    Optional CheckBox_Edycja As CheckBox = Nothing,
@@ -61,7 +62,8 @@ Public Class JKDGV_Class
 
         DGV.AutoGenerateColumns = False
         If Autorozmiar_Kolumn Then DGV.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells
-        If Wysokosc_Wiersza > 0 Then DGV.RowTemplate.Height = Wysokosc_Wiersza
+        ' A height of -1 fits the rows to their text.
+        If Wysokosc_Wiersza > 0 Then DGV.RowTemplate.Height = Wysokosc_Wiersza Else Dopasuj_Wiersze = True
         If Menu_Kontekstowe Then
             Menu_DGV = New ContextMenuStrip
             Dim Edycja As New ToolStripMenuItem("Edycja w siatce") With {.CheckOnClick = True,
@@ -119,6 +121,7 @@ Public Class JKDGV_Class
             Next
         End If
         DGV.DataSource = New BindingSource(Lista, "")
+        If Dopasuj_Wiersze Then DGV.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells)
     End Sub
 
     Private Shared Function Typ_Elementu(Lista As Object) As Type

@@ -35,6 +35,7 @@ Public Module Module_Form_Status
         With _Form_Status
             If Tytul <> "" Then .Text = Tytul
             If Wyczysc Then .RTB_Opis.Clear()
+            If Not Bez_Pokazywania AndAlso Not .Visible Then .Show()
             .RTB_Opis.SelectionStart = .RTB_Opis.TextLength
             .RTB_Opis.SelectionLength = 0
             .RTB_Opis.SelectionColor = Kolor
@@ -42,7 +43,6 @@ Public Module Module_Form_Status
             .RTB_Opis.SelectedText = Linia & vbLf
             .RTB_Opis.SelectionStart = .RTB_Opis.TextLength
             .RTB_Opis.ScrollToCaret()
-            If Not Bez_Pokazywania AndAlso Not .Visible Then .Show()
         End With
         If Zapisz_do_LOGu Then LOG_Zapisz_do_LOGu(Linia, "", "Ścieżka do plików LOG")
         Application.DoEvents()

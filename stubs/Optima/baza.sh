@@ -5,6 +5,8 @@
 # answers on that port, it only (re)loads the file. Stop it with: pg_ctl -D <folder> stop
 set -euo pipefail
 PORT=${OPTIMA_PORT:-54329}
+# Debian's package keeps the server tools out of PATH.
+PATH="$PATH:$(ls -d /usr/lib/postgresql/*/bin 2>/dev/null | tail -n 1)"
 SQL="$(cd "$(dirname "$0")" && pwd)/cdn_firma.sql"
 PSQL=(psql -X -q -v ON_ERROR_STOP=1 -h 127.0.0.1 -p "$PORT" -U postgres)
 export PGCLIENTENCODING=UTF8
