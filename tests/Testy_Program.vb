@@ -56,6 +56,15 @@ Public Class Testy_Program
                         Assert.Equal(CStr(Kontrahenci.Rows(1)("Knt_KntID")), Okno.Wybrane_ID)
                         Assert.Equal("[" & Kontrahenci.Rows(1)("Knt_Kod") & "] " & Kontrahenci.Rows(1)("Knt_Nazwa1"), Okno.Wybrane_Nazwa)
 
+                        Dim Dwuklik As New Form6
+                        Z_Oknami(Of Form6)(Sub() Dwuklik.ShowDialog(),
+                            Sub(Dialog)
+                                Dialog.DGV_DOK.Rows(2).Selected = True
+                                GetType(DataGridView).GetMethod("OnCellMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Dialog.DGV_DOK,
+                                    {New DataGridViewCellMouseEventArgs(1, 2, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))})
+                            End Sub)
+                        Assert.Equal(CStr(Kontrahenci.Rows(2)("Knt_KntID")), Dwuklik.Wybrane_ID)
+
                         Dim Zamkniete As New Form6
                         Z_Oknami(Of Form6)(Sub() Zamkniete.ShowDialog())
                         Assert.Equal("-1", Zamkniete.Wybrane_ID)

@@ -142,10 +142,12 @@ Public Module Wspolne
     ''' </summary>
     Public Function Z_Oknami(Of T As Form)(Akcja As Action, Optional Krok As Action(Of T) = Nothing) As List(Of String)
         Dim Teksty As New List(Of String)
+        Dim Obsluzone As New HashSet(Of Form)
         Dim Zegar As New Windows.Forms.Timer With {.Interval = 300}
         AddHandler Zegar.Tick, Sub()
                                    For Each Otwarte In Application.OpenForms.OfType(Of T).Where(Function(f) f.Modal).ToList
-                                       Teksty.Add(Tekst(Otwarte))
+                                       ' A window still open after its step is closed, so a broken step fails the test instead of hanging it.
+                                       If Obsluzone.Add(Otwarte) Then Teksty.Add(Tekst(Otwarte)) Else Otwarte.Close() : Continue For
                                        If Krok Is Nothing Then Otwarte.Close() Else Krok(Otwarte)
                                    Next
                                End Sub

@@ -14,12 +14,14 @@ Public Module JK_Rejestry
     End Property
 
     ''' <summary>
-    ''' Returns the saved value, or "" where none is saved; Komunikat_Bledu reports a missing key
+    ''' Returns the saved value, the registered default, or "" where there is neither; Komunikat_Bledu reports a missing key
     ''' in the status window.
     ''' </summary>
     Public Function Rejestr_Odczytaj(Nazwa As String, Optional Komunikat_Bledu As Boolean = True) As Object
         Using Rejestr = Registry.CurrentUser.CreateSubKey(Klucz)
             Dim Wartosc = Rejestr.GetValue(Nazwa)
+            ' A registered parameter with no saved value gives its default (the library's own are registered on first use).
+            If Wartosc Is Nothing Then Wartosc = MyApp_Par_Dodatkowe.Lista.Find(Function(p) p.Nazwa = Nazwa)?.Domyslna
             If Wartosc Is Nothing Then
                 If Komunikat_Bledu Then Form_Status_Dodaj_Opis("#CBrak parametru: " & Nazwa)
                 Return ""
