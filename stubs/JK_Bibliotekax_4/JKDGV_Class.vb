@@ -19,15 +19,12 @@ Public Class JKDGV_Class
     Public DGV As DataGridView
     Public Kolumny As Kolumny_Class
     Public CheckBox_Edycja As CheckBox
-    Public CheckBox_AutoSzukanie As CheckBox
-    Public Button_Odswiez As Button
-    Public DataSource_Type As DataSource_Type_Enum
     Public Menu_DGV As ContextMenuStrip
     Public Dane As Object
     Private Dopasuj_Wiersze As Boolean
 
     ''' <summary>
-    ''' Parameters that take Object are accepted for the caller's sake and not used. Menu_Kontekstowe
+    ''' The search, refresh and data-source parameters are accepted for the caller's sake and not used. Menu_Kontekstowe
     ''' gives the grid a menu that switches editing on the grid; Autorozmiar_Kolumn sizes columns to
     ''' their content; Wysokosc_Wiersza &gt; 0 sets the row height, -1 fits it to the text; Dane, when a list, is bound at once.
     ''' </summary>
@@ -56,9 +53,6 @@ Public Class JKDGV_Class
         Me.DGV = DGV
         Me.Kolumny = If(Kolumny, New Kolumny_Class)
         Me.CheckBox_Edycja = CheckBox_Edycja
-        Me.CheckBox_AutoSzukanie = CheckBox_AutoSzukanie
-        Me.Button_Odswiez = Button_Odswiez
-        Me.DataSource_Type = DataSource_Type
 
         DGV.AutoGenerateColumns = False
         If Autorozmiar_Kolumn Then DGV.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells

@@ -1,3 +1,4 @@
+' Part of the working replacement of the library JK_Bibliotekax_4, written for this project.
 ''' <summary>
 ''' General helpers of the library: licence state, error handling, the log, texts and dates.
 ''' </summary>

@@ -1,3 +1,4 @@
+' Part of the working replacement of the library JK_Bibliotekax_4, written for this project.
 ''' <summary>
 ''' The documents read from a sheet: headers with their positions and attributes, before they
 ''' are created in Optima.

@@ -1,3 +1,4 @@
+' Part of the working replacement of the library JK_Bibliotekax_4, written for this project.
 Imports Npgsql
 
 ''' <summary>

@@ -1,3 +1,4 @@
+' Part of the working replacement of the library JK_Bibliotekax_4, written for this project.
 ' Opens an address in the browser. JK_Google imports this module, so its Process.Start(url) comes
 ' here: on Windows it is System.Diagnostics.Process.Start; elsewhere (Mono's Process.Start(url)
 ' fails on Linux) it runs xdg-open with the address, which with no desktop runs the program named

@@ -1,3 +1,4 @@
+' Part of the working replacement of the library JK_Bibliotekax_4, written for this project.
 ''' <summary>
 ''' The register of the program's parameters: each is shown in the parameter editor under its
 ''' group, and its default is saved where no value is saved yet. The library registers its own.
