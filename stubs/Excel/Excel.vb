@@ -88,10 +88,10 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ' By 1-based position, or by name.
+        ' By 1-based position.
         Default Public ReadOnly Property Item(Index As Object) As Worksheet
             Get
-                Return New Worksheet(If(TypeOf Index Is String, Book.Worksheet(CStr(Index)), Book.Worksheet(CInt(Index))))
+                Return New Worksheet(Book.Worksheet(CInt(Index)))
             End Get
         End Property
     End Class
@@ -173,15 +173,11 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ' Get: the top-left cell's value (Nothing when empty). Set: every cell; a String is written as text.
-        Public Property Value As Object
-            Get
-                Dim cell = Sheet.Cell(Row1, Col1)
-                Return If(cell.IsEmpty(), Nothing, cell.Value)
-            End Get
+        ' Writes the text into every cell.
+        Public WriteOnly Property Value As Object
             Set(v As Object)
                 For Each cell In Sheet.Range(Row1, Col1, Row2, Col2).Cells()
-                    If v Is Nothing Then cell.Clear(XLClearOptions.Contents) Else If TypeOf v Is String Then cell.SetValue(CStr(v)) Else cell.Value = v
+                    cell.SetValue(CStr(v))
                 Next
             End Set
         End Property
@@ -199,11 +195,8 @@ Namespace Microsoft.Office.Interop.Excel
             Me.Cells = cells
         End Sub
 
-        ' Get: the top-left cell's. Set: every cell of the range.
-        Public Property Bold As Boolean
-            Get
-                Return Cells.FirstCell().Style.Font.Bold
-            End Get
+        ' Every cell of the range.
+        Public WriteOnly Property Bold As Boolean
             Set(v As Boolean)
                 Cells.Style.Font.Bold = v
             End Set
