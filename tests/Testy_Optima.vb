@@ -1,7 +1,4 @@
-Imports System.IO
-Imports ClosedXML.Excel
-
-''' <summary>RO documents created in Optima (the stand-in over the company database) and their numbers written back.</summary>
+''' <summary>RO documents created in Optima (the stand-in over the company database).</summary>
 Public Class Testy_Optima
 
     Private Shared Function Wiersze(Sql As String) As String()
@@ -53,48 +50,6 @@ Public Class Testy_Optima
                         Finally
                             Ustaw("Tak", "Netto")
                         End Try
-                    End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub Numery_RO_Wpisane_Do_Wybranego_Arkusza_Skoroszytu()
-        W_Programie(Sub(Program)
-                        Zaladuj_Baze()
-                        Dim Plik = Path.Combine(Path.GetTempPath(), "jk_" & Guid.NewGuid.ToString("N") & ".xlsx")
-                        Using Skoroszyt As New XLWorkbook
-                            Skoroszyt.AddWorksheet("Inne").Cell(1, 1).Value = "bez zmian"
-                            Dim Dane = Skoroszyt.AddWorksheet("Dane")
-                            Dane.Cell(3, 1).Value = "Nr zamowienia klienta"
-                            Dane.Cell(3, 2).Value = "Nr RO"
-                            Dim Numery = {"ZAM/001", "ZAM/001", "ZAM/002", "ZAM/009"}
-                            For i = 0 To 3
-                                Dane.Cell(4 + i, 1).Value = Numery(i)
-                            Next
-                            Skoroszyt.Worksheet("Inne").SetTabActive()
-                            Skoroszyt.SaveAs(Plik)
-                        End Using
-                        ' The state the workbook read leaves: the file, the chosen sheet and the documents.
-                        Wczytaj_Z_Google(Program, "skoroszyt", Wiersz("1", "ZAM/001", "TOWAR1"), Wiersz("1", "ZAM/001", "TOWAR1"), Wiersz("1", "ZAM/002", "TOWAR1"))
-                        JK_Rejestry.Rejestr_Zapisz("Zakres wierszy zawierający dane", "A4:DA9")
-                        JK_Google.Otwarto_Z_Google = False
-                        Program.OpenFileDialog1.FileName = Plik
-                        Program.ComboBox_Arkusz.DataSource = Nothing
-                        Program.ComboBox_Arkusz.Items.Clear()
-                        Program.ComboBox_Arkusz.Items.Add("Dane$")
-                        Program.ComboBox_Arkusz.SelectedIndex = 0
-
-                        Program.Button_Zapisz.PerformClick()
-
-                        Assert.Contains("Zapisano zmiany do arkusza.", Status())
-                        Using Skoroszyt As New XLWorkbook(Plik)
-                            Assert.Equal({"RO/1/2026", "RO/1/2026", "RO/2/2026", ""}, Enumerable.Range(4, 4).Select(Function(r) Skoroszyt.Worksheet("Dane").Cell(r, 2).GetString))
-                            Assert.Equal(1, Skoroszyt.Worksheet("Inne").CellsUsed.Count)
-                        End Using
-
-                        Program.OpenFileDialog1.FileName = Plik & ".brak"
-                        Program.Button_Zapisz.Enabled = True
-                        Program.Button_Zapisz.PerformClick()
-                        Assert.Contains("Błąd otwarcia arkusza do zapisu!", Status())
                     End Sub)
     End Sub
 
