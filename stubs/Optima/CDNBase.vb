@@ -38,15 +38,15 @@ Namespace CDNBase
         Public Function CreateObject(ProgID As String, Optional Arg As Object = Nothing) As Object
             Select Case ProgID.Trim().ToUpperInvariant()
                 Case "CDN.KONTRAHENCI"
-                    Return New ICollection(Me, "cdn.Kontrahenci", "Knt_KntID", Function(w) New CDNHeal.IKontrahent With {.ID = w("Knt_KntID"), .Akronim = w("Knt_Kod"), .Nazwa1 = w("Knt_Nazwa1"), .NipKraj = w("Knt_NipKraj") & "", .Export = w("Knt_Export")}, Function() New CDNHeal.IKontrahent)
+                    Return New ICollection(Me, "cdn.Kontrahenci", "Knt_KntID", Function(w) New CDNHeal.IKontrahent With {.ID = w("Knt_KntID"), .Akronim = w("Knt_Kod"), .Nazwa1 = w("Knt_Nazwa1"), .NipKraj = w("Knt_NipKraj") & "", .Export = w("Knt_Export")})
                 Case "CDN.TOWARY"
                     Return New CDNTwrb1.Towary(Me)
                 Case "CDN.DEFINICJEDOKUMENTOW"
-                    Return New ICollection(Me, "cdn.DokDefinicje", "DDf_DDfID", Function(w) New CDNHeal.DefinicjaDokumentu With {.ID = w("DDf_DDfID"), .Symbol = w("DDf_Symbol")}, Function() New CDNHeal.DefinicjaDokumentu)
+                    Return New ICollection(Me, "cdn.DokDefinicje", "DDf_DDfID", Function(w) New CDNHeal.DefinicjaDokumentu With {.ID = w("DDf_DDfID"), .Symbol = w("DDf_Symbol")})
                 Case "CDN.WALUTY"
-                    Return New ICollection(Me, "cdn.WalNazwy", "WNa_WNaID", Function(w) New CDNHeal.Waluta With {.Symbol = w("WNa_Symbol")}, Function() New CDNHeal.Waluta)
+                    Return New ICollection(Me, "cdn.WalNazwy", "WNa_WNaID", Function(w) New CDNHeal.Waluta With {.Symbol = w("WNa_Symbol")})
                 Case "CDN.DEFINICJEATRYBUTOW"
-                    Return New ICollection(Me, "cdn.DefAtrybuty", "DeA_DeAID", Function(w) New CDNTwrb1.DefAtrybut With {.ID = w("DeA_DeAID"), .Kod = w("DeA_Kod")}, Function() New CDNTwrb1.DefAtrybut)
+                    Return New ICollection(Me, "cdn.DefAtrybuty", "DeA_DeAID", Function(w) New CDNTwrb1.DefAtrybut With {.ID = w("DeA_DeAID")})
                 Case "CDN.DOKUMENTYHAMAG"
                     Return New CDNHlmn.DokumentyHaMag(Me)
             End Select
@@ -77,7 +77,7 @@ Namespace CDNBase
                             Dim TrEID = Baza.Wstaw(c, "cdn.TraElem", "TrE_TrEID", "TrE_TrNId, TrE_Lp, TrE_TwrId, TrE_Ilosc, TrE_Cena0WD, TrE_Opis", TrNID, Lp, Baza.Id(e.Towar), CDec(e.Ilosc), CDec(e.Cena0WD), e.Opis)
                             Baza.Wstaw_Atrybuty(c, e.Atrybuty, Nothing, TrEID)
                         Next
-                        Wyniki.Add({d, TrNID, Pelny})
+                        Wyniki.Add({d, Pelny})
                     Next
                     t.Commit()
                 End Using
@@ -87,7 +87,7 @@ Namespace CDNBase
             End Try
             For Each w In Wyniki
                 Dim d As CDNHlmn.IDokumentHaMag = w(0)
-                d.ID = w(1) : d.NumerPelny = w(2) : d.Zapisany = True
+                d.NumerPelny = w(1) : d.Zapisany = True
             Next
         End Sub
     End Class
@@ -101,16 +101,12 @@ Namespace CDNBase
         Private ReadOnly Nowy As Func(Of Object)
         Friend ReadOnly Lista As New List(Of Object)
 
-        Friend Sub New(Sesja As AdoSession, Tabela As String, Klucz As String, Z_Wiersza As Func(Of Dictionary(Of String, Object), Object), Nowy As Func(Of Object))
+        Friend Sub New(Sesja As AdoSession, Tabela As String, Klucz As String, Z_Wiersza As Func(Of Dictionary(Of String, Object), Object), Optional Nowy As Func(Of Object) = Nothing)
             Me.Sesja = Sesja : Me.Tabela = Tabela : Me.Klucz = Klucz : Me.Z_Wiersza = Z_Wiersza : Me.Nowy = Nowy
         End Sub
 
-        ''' <summary>
-        ''' Filter is SQL text used as it is after WHERE, or the ID (an Integer) of the row; a collection with no
-        ''' table (Elementy, Atrybuty) takes a 1-based index.
-        ''' </summary>
+        ''' <summary>Filter is SQL text used as it is after WHERE, or the ID (an Integer) of the row.</summary>
         Public Function Item(Filter As Object) As Object
-            If Tabela Is Nothing Then Return Lista(CInt(Filter) - 1)
             Dim w As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             Try
                 Using c = Baza.Otworz(Sesja.Polaczenie), r = If(TypeOf Filter Is Integer, Baza.Polecenie(c, "SELECT * FROM " & Tabela & " WHERE " & Klucz & " = @p0", Filter), Baza.Polecenie(c, "SELECT * FROM " & Tabela & " WHERE " & Filter)).ExecuteReader()
@@ -133,13 +129,10 @@ Namespace CDNBase
             Return o
         End Function
 
-        ''' <summary>The rows of the table, or the items of a collection with no table.</summary>
+        ''' <summary>The items added.</summary>
         Public ReadOnly Property Count As Integer
             Get
-                If Tabela Is Nothing Then Return Lista.Count
-                Using c = Baza.Otworz(Sesja.Polaczenie)
-                    Return CInt(Baza.Polecenie(c, "SELECT count(*) FROM " & Tabela).ExecuteScalar())
-                End Using
+                Return Lista.Count
             End Get
         End Property
     End Class

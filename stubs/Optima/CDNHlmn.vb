@@ -7,7 +7,7 @@ Namespace CDNHlmn
     Public Class DokumentyHaMag
         Inherits CDNBase.ICollection
         Friend Sub New(Sesja As CDNBase.AdoSession)
-            MyBase.New(Sesja, "cdn.TraNag", "TrN_TrNID", Function(w) New IDokumentHaMag With {.ID = w("TrN_TrNID"), .NumerPelny = w("TrN_NumerPelny"), .NumerObcy = w("TrN_NumerObcy") & "", .Zapisany = True}, Function() New IDokumentHaMag)
+            MyBase.New(Sesja, "cdn.TraNag", "TrN_TrNID", Function(w) New IDokumentHaMag With {.NumerPelny = w("TrN_NumerPelny"), .NumerObcy = w("TrN_NumerObcy") & "", .Zapisany = True}, Function() New IDokumentHaMag)
         End Sub
 
         Public Overrides Function AddNew() As Object
@@ -22,8 +22,6 @@ Namespace CDNHlmn
         Private _Odbiorca As CDNHeal.IKontrahent
         Friend Zapisany As Boolean
 
-        ''' <summary>TrN_TrNID after Save (0 before).</summary>
-        Public Property ID As Integer
         Public Property Rodzaj As Integer
         Public Property TypDokumentu As Integer
         Public Property NumerObcy As String = ""

@@ -29,20 +29,17 @@ Namespace CDNTwrb1
     Public Class Towary
         Inherits CDNBase.ICollection
         Friend Sub New(Sesja As CDNBase.AdoSession)
-            MyBase.New(Sesja, "cdn.Towary", "Twr_TwrId", Function(w) New Towar With {.ID = w("Twr_TwrId"), .Kod = w("Twr_Kod"), .Nazwa = w("Twr_Nazwa")}, Function() New Towar)
+            MyBase.New(Sesja, "cdn.Towary", "Twr_TwrId", Function(w) New Towar With {.ID = w("Twr_TwrId")})
         End Sub
     End Class
 
     ''' <summary>A row of cdn.Towary.</summary>
     Public Class Towar
         Public Property ID As Integer
-        Public Property Kod As String
-        Public Property Nazwa As String
     End Class
 
     ''' <summary>A row of cdn.DefAtrybuty.</summary>
     Public Class DefAtrybut
         Public Property ID As Integer
-        Public Property Kod As String
     End Class
 End Namespace

@@ -17,26 +17,21 @@ CREATE TABLE cdn.Kontrahenci (
 
 CREATE TABLE cdn.Towary (
   Twr_TwrId serial PRIMARY KEY,
-  Twr_Kod   text NOT NULL UNIQUE,
-  Twr_Nazwa text NOT NULL DEFAULT '');
+  Twr_Kod   text NOT NULL UNIQUE);
 
 CREATE TABLE cdn.DokDefinicje (
   DDf_DDfID serial PRIMARY KEY,
   DDf_Symbol text NOT NULL,
-  DDf_Nazwa text NOT NULL DEFAULT '',
-  DDf_Klasa int NOT NULL,
   DDf_Nieaktywna int NOT NULL DEFAULT 0);
 
 CREATE TABLE cdn.WalNazwy (
   WNa_WNaID serial PRIMARY KEY,
   WNa_Symbol text NOT NULL UNIQUE,
-  WNa_Nazwa text NOT NULL DEFAULT '',
   WNa_Nieaktualizowana int NOT NULL DEFAULT 0);
 
 CREATE TABLE cdn.DefAtrybuty (
   DeA_DeAID serial PRIMARY KEY,
-  DeA_Kod   text NOT NULL UNIQUE,
-  DeA_Nazwa text NOT NULL DEFAULT '');
+  DeA_Kod   text NOT NULL UNIQUE);
 
 -- Saved documents (headers), their elements and the attributes of both.
 CREATE TABLE cdn.TraNag (
@@ -85,30 +80,30 @@ INSERT INTO cdn.Kontrahenci (Knt_Kod, Knt_Nazwa1, Knt_NipKraj, Knt_Export) VALUE
   ('KLIENT2', 'Müller Stahlhandel GmbH', 'DE', 10),
   ('ODBIORCA1', 'Zakład Obróbki Metali Żelaznych S.A.', '', 0);
 
-INSERT INTO cdn.Towary (Twr_Kod, Twr_Nazwa) VALUES
-  ('99999BS', 'Wyrób stalowy według zamówienia'),
-  ('99999BR', 'Wyrób stalowy rozliczany wagowo (cena za kg)'),
-  ('99999BW', 'Wyrób stalowy obrobiony mechanicznie'),
-  ('TOWAR1', 'Towar handlowy przykładowy'),
-  ('Kod w Optimie', 'Usługa (cięcie, obróbka, transport)');
+INSERT INTO cdn.Towary (Twr_Kod) VALUES
+  ('99999BS'),
+  ('99999BR'),
+  ('99999BW'),
+  ('TOWAR1'),
+  ('Kod w Optimie');
 
-INSERT INTO cdn.DokDefinicje (DDf_Symbol, DDf_Nazwa, DDf_Klasa) VALUES
-  ('RO', 'Rezerwacja odbiorcy (zamówienie sprzedaży)', 308);
+INSERT INTO cdn.DokDefinicje (DDf_Symbol) VALUES
+  ('RO');
 
-INSERT INTO cdn.WalNazwy (WNa_Symbol, WNa_Nazwa) VALUES
-  ('PLN', 'Złoty polski'), ('EUR', 'Euro'), ('USD', 'Dolar amerykański');
+INSERT INTO cdn.WalNazwy (WNa_Symbol) VALUES
+  ('PLN'), ('EUR'), ('USD');
 
-INSERT INTO cdn.DefAtrybuty (DeA_Kod, DeA_Nazwa) VALUES
-  ('Tydzień wykonania', 'Tydzień wykonania zamówienia'),
-  ('GATUNEK/GRADE', 'Gatunek materiału'),
-  ('WYM1_ZEWN', 'Wymiar 1: średnica zewnętrzna'),
-  ('WYM1_WEWN', 'Wymiar 1: średnica wewnętrzna'),
-  ('WYM1_DLUG', 'Wymiar 1: długość'),
-  ('WYM2_ZEWN', 'Wymiar 2: średnica zewnętrzna'),
-  ('WYM2_WEWN', 'Wymiar 2: średnica wewnętrzna'),
-  ('WYM2_DLUG', 'Wymiar 2: długość'),
-  ('WYM3_ZEWN', 'Wymiar 3: średnica zewnętrzna'),
-  ('WYM3_WEWN', 'Wymiar 3: średnica wewnętrzna'),
-  ('WYM3_DLUG', 'Wymiar 3: długość'),
-  ('WAGA/WEIGHT', 'Waga pozycji'),
-  ('WAGA_JEDNOSTKOWA', 'Waga jednostkowa');
+INSERT INTO cdn.DefAtrybuty (DeA_Kod) VALUES
+  ('Tydzień wykonania'),
+  ('GATUNEK/GRADE'),
+  ('WYM1_ZEWN'),
+  ('WYM1_WEWN'),
+  ('WYM1_DLUG'),
+  ('WYM2_ZEWN'),
+  ('WYM2_WEWN'),
+  ('WYM2_DLUG'),
+  ('WYM3_ZEWN'),
+  ('WYM3_WEWN'),
+  ('WYM3_DLUG'),
+  ('WAGA/WEIGHT'),
+  ('WAGA_JEDNOSTKOWA');
