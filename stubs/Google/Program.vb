@@ -108,20 +108,15 @@ Module Program
         End If
         Dim book = JsonConvert.DeserializeObject(Of JObject)(IO.File.ReadAllText(file), settings)
 
-        ' A1 notation: [sheet!]range, the sheet name possibly in '' quotes; a sheet alone means all of it.
+        ' A1 notation: sheet!range, the sheet name unquoted, as the program sends it.
         Dim bang = range.LastIndexOf("!"c)
-        Dim sheet = If(bang < 0, range, range.Substring(0, bang)), a1 = If(bang < 0, "", range.Substring(bang + 1)).ToUpperInvariant()
-        If sheet.Length >= 2 AndAlso sheet.StartsWith("'") AndAlso sheet.EndsWith("'") Then sheet = sheet.Substring(1, sheet.Length - 2).Replace("''", "'")
-        If bang < 0 AndAlso book(sheet) Is Nothing AndAlso Regex.IsMatch(range, "^[A-Za-z]*\d*(:[A-Za-z]*\d*)?$") AndAlso book.Count > 0 Then
-            sheet = book.Properties().First().Name : a1 = range.ToUpperInvariant()
-        End If
+        Dim sheet = range.Substring(0, Math.Max(bang, 0)), a1 = range.Substring(bang + 1).ToUpperInvariant()
         Dim rows = TryCast(book(sheet), JArray)
         Dim m = Regex.Match(a1, "^([A-Z]*)(\d*)(?::([A-Z]*)(\d*))?$")
-        If rows Is Nothing OrElse Not m.Success OrElse (a1 <> "" AndAlso m.Groups(1).Value & m.Groups(2).Value = "") Then
+        If rows Is Nothing OrElse Not m.Success OrElse m.Groups(1).Value & m.Groups(2).Value = "" Then
             Return (400, ApiError(400, "Unable to parse range: " & range, "INVALID_ARGUMENT"), Nothing)
         End If
         Dim grid = rows.Select(Function(r) r.Select(Function(c) Text(c)).ToList()).ToList()
-        If a1 = "" Then a1 = "A1:" & ColName(Math.Max(1, grid.Select(Function(r) r.Count).DefaultIfEmpty(0).Max()) - 1) & Math.Max(1, grid.Count)
         Dim e = If(m.Groups(3).Success, 3, 1)   ' a single cell is its own end
         Dim c0 = ColIndex(m.Groups(1).Value, 0), r0 = RowIndex(m.Groups(2).Value, 0)
         Dim c1 = ColIndex(m.Groups(e).Value, Big), r1 = RowIndex(m.Groups(e + 1).Value, Big)
