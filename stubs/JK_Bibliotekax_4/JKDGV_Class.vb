@@ -7,26 +7,21 @@ Imports System.Reflection
 ''' </summary>
 Public Class JKDGV_Class
 
-    ''' <summary>The columns to show; an empty list shows every simple property.</summary>
+    ''' <summary>Accepted for the caller's sake: every simple property gets a column.</summary>
     Public Class Kolumny_Class
-        Public Nazwy As New List(Of String)
     End Class
 
     Public Enum DataSource_Type_Enum
         DataSource_EXCEL_Ilosc_Wierszy_25
     End Enum
 
-    Public DGV As DataGridView
-    Public Kolumny As Kolumny_Class
-    Public CheckBox_Edycja As CheckBox
-    Public Menu_DGV As ContextMenuStrip
-    Public Dane As Object
+    Private DGV As DataGridView
+    Private CheckBox_Edycja As CheckBox
     Private Dopasuj_Wiersze As Boolean
 
     ''' <summary>
-    ''' The search, refresh and data-source parameters are accepted for the caller's sake and not used. Menu_Kontekstowe
-    ''' gives the grid a menu that switches editing on the grid; Autorozmiar_Kolumn sizes columns to
-    ''' their content; Wysokosc_Wiersza &gt; 0 sets the row height, -1 fits it to the text; Dane, when a list, is bound at once.
+    ''' The search, refresh, data-source, menu, column-size and data parameters are accepted for the caller's sake and
+    ''' not used. Wysokosc_Wiersza &gt; 0 sets the row height, -1 fits it to the text.
     ''' </summary>
     Public Sub New(DGV As DataGridView, Kolumny As Kolumny_Class,
                    Optional CheckBox_Edycja As CheckBox = Nothing,
@@ -51,37 +46,23 @@ Public Class JKDGV_Class
                    Optional Kolumna_Sortowania As Object = Nothing,
                    Optional Dane As Object = Nothing)
         Me.DGV = DGV
-        Me.Kolumny = If(Kolumny, New Kolumny_Class)
         Me.CheckBox_Edycja = CheckBox_Edycja
 
         DGV.AutoGenerateColumns = False
-        If Autorozmiar_Kolumn Then DGV.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells
         ' A height of -1 fits the rows to their text.
         If Wysokosc_Wiersza > 0 Then DGV.RowTemplate.Height = Wysokosc_Wiersza Else Dopasuj_Wiersze = True
-        If Menu_Kontekstowe Then
-            Menu_DGV = New ContextMenuStrip
-            Dim Edycja As New ToolStripMenuItem("Edycja w siatce") With {.CheckOnClick = True,
-                .Checked = CheckBox_Edycja IsNot Nothing AndAlso CheckBox_Edycja.Checked}
-            AddHandler Edycja.CheckedChanged, Sub() Ustaw_Edycje(Edycja.Checked)
-            Menu_DGV.Items.Add(Edycja)
-            DGV.ContextMenuStrip = Menu_DGV
-        End If
-        If TypeOf Dane Is IEnumerable Then Odswiez_DGV(Dane)
     End Sub
 
-    Private Sub Ustaw_Edycje(Wlaczona As Boolean)
-        DGV.ReadOnly = Not Wlaczona
-        If CheckBox_Edycja IsNot Nothing Then CheckBox_Edycja.Checked = Wlaczona
-    End Sub
-
-    ''' <summary>The grid becomes read-only and loses its menu.</summary>
+    ''' <summary>The grid becomes read-only.</summary>
     Public Sub Ukryj_Menu_Tylko_Odczyt_Danych()
-        DGV.ContextMenuStrip = Nothing
-        Ustaw_Edycje(False)
+        DGV.ReadOnly = True
         DGV.AllowUserToAddRows = False
         DGV.AllowUserToDeleteRows = False
         DGV.EditMode = DataGridViewEditMode.EditProgrammatically
-        If CheckBox_Edycja IsNot Nothing Then CheckBox_Edycja.Enabled = False
+        If CheckBox_Edycja IsNot Nothing Then
+            CheckBox_Edycja.Checked = False
+            CheckBox_Edycja.Enabled = False
+        End If
     End Sub
 
     ''' <summary>Sets the header text of the column, creating the column (bound by that name) if missing.</summary>
@@ -104,14 +85,12 @@ Public Class JKDGV_Class
     ''' number, date, enum, or their Nullable) of the element type; existing columns stay as they are.
     ''' </summary>
     Public Sub Odswiez_DGV(Lista As Object)
-        Dane = Lista
         DGV.DataSource = Nothing
         If Lista Is Nothing Then Return
         Dim Typ As Type = Typ_Elementu(Lista)
         If Typ IsNot Nothing Then
             For Each P In Typ.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
-                If P.CanRead AndAlso P.GetIndexParameters().Length = 0 AndAlso Czy_Prosty(P.PropertyType) AndAlso
-                   (Kolumny.Nazwy.Count = 0 OrElse Kolumny.Nazwy.Contains(P.Name)) Then Dodaj_Kolumne(P.Name)
+                If P.CanRead AndAlso P.GetIndexParameters().Length = 0 AndAlso Czy_Prosty(P.PropertyType) Then Dodaj_Kolumne(P.Name)
             Next
         End If
         DGV.DataSource = New BindingSource(Lista, "")
@@ -121,9 +100,6 @@ Public Class JKDGV_Class
     Private Shared Function Typ_Elementu(Lista As Object) As Type
         For Each I In Lista.GetType().GetInterfaces()
             If I.IsGenericType AndAlso I.GetGenericTypeDefinition() Is GetType(IEnumerable(Of )) Then Return I.GetGenericArguments()(0)
-        Next
-        For Each E In CType(Lista, IEnumerable)
-            If E IsNot Nothing Then Return E.GetType()
         Next
         Return Nothing
     End Function
