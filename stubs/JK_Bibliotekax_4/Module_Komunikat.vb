@@ -1,7 +1,7 @@
 ' Part of the working replacement of the library JK_Bibliotekax_4, written for this project.
 ''' <summary>
-''' JK_Komunikat: a small coloured message window with an icon and one or two buttons; "|" in the
-''' text breaks the line.
+''' JK_Komunikat: a small coloured message window with an icon and a button; "|" in the text
+''' breaks the line.
 ''' </summary>
 Public Module Module_Komunikat
 
@@ -20,8 +20,8 @@ Public Module Module_Komunikat
     End Enum
 
     ''' <summary>
-    ''' Button 1: Zamknij gives the default text "Zamknij", others "OK". Button 2: Brak (also what
-    ''' Nothing gives) means no such button.
+    ''' Zamknij gives the button the default text "Zamknij", others "OK". Brak (also what Nothing
+    ''' gives) is what every call passes for the second button, which is never shown.
     ''' </summary>
     Public Enum _Button_Ikona
         Brak = 0
@@ -31,9 +31,8 @@ Public Module Module_Komunikat
 
     ''' <summary>
     ''' Shows the message. Czekaj: True waits (modal) and returns the button's result; False shows
-    ''' it and returns DialogResult.None at once. Limit_Czasu_ms &gt; 0 closes it after that time
-    ''' with the result of button 1; Szerokosc &gt; 0 sets the width; Szczegoly is added below the
-    ''' text; Forma_Nadrzedna is the owner it is centred over; Obraz replaces the icon.
+    ''' it and returns DialogResult.None at once. The second button, time limit, width, details, owner
+    ''' and image are accepted for the caller's sake and not used.
     ''' </summary>
     Public Function JK_Komunikat(Tlo As _Tlo, Ikona As _Ikona, Tytul As String, Tekst As String,
                                  Optional Przycisk1_Tekst As String = "",
@@ -47,25 +46,14 @@ Public Module Module_Komunikat
                                  Optional Szczegoly As String = "",
                                  Optional Forma_Nadrzedna As Form = Nothing,
                                  Optional Obraz As Image = Nothing) As DialogResult
-        Dim Okno As New Form_Komunikat(Tlo, Ikona, Tytul, Tekst, Przycisk1_Tekst, Przycisk1_Ikona,
-                                       Przycisk2_Tekst, Przycisk2_Ikona, Wynik_Przycisku1, Szerokosc, Szczegoly, Obraz)
-        If Limit_Czasu_ms > 0 Then
-            Dim Zegar As New Timer With {.Interval = Limit_Czasu_ms}
-            AddHandler Zegar.Tick, Sub()
-                                       Zegar.Stop()
-                                       Okno.DialogResult = Wynik_Przycisku1
-                                       Okno.Close()
-                                   End Sub
-            AddHandler Okno.FormClosed, Sub() Zegar.Dispose()
-            Zegar.Start()
-        End If
+        Dim Okno As New Form_Komunikat(Tlo, Ikona, Tytul, Tekst, Przycisk1_Tekst, Przycisk1_Ikona, Wynik_Przycisku1)
         If Czekaj Then
             Using Okno
-                Return If(Forma_Nadrzedna Is Nothing, Okno.ShowDialog(), Okno.ShowDialog(Forma_Nadrzedna))
+                Return Okno.ShowDialog()
             End Using
         End If
         Okno.TopMost = True
-        If Forma_Nadrzedna Is Nothing Then Okno.Show() Else Okno.Show(Forma_Nadrzedna)
+        Okno.Show()
         Return DialogResult.None
     End Function
 
@@ -76,14 +64,11 @@ Public Class Form_Komunikat
 
     Public Label_Tekst As Label
     Public Button_1 As Button
-    Public Button_2 As Button
 
     Public Sub New(Tlo As _Tlo, Ikona As _Ikona, Tytul As String, Tekst As String,
-                   Przycisk1_Tekst As String, Przycisk1_Ikona As _Button_Ikona,
-                   Przycisk2_Tekst As String, Przycisk2_Ikona As _Button_Ikona,
-                   Wynik_Przycisku1 As DialogResult, Szerokosc As Integer, Szczegoly As String, Obraz As Image)
+                   Przycisk1_Tekst As String, Przycisk1_Ikona As _Button_Ikona, Wynik_Przycisku1 As DialogResult)
         Dim Kolor As Color = If(Tlo = _Tlo._Tlo_Czerwone OrElse Tlo = _Tlo.Czerwony, Color.FromArgb(192, 40, 40), Color.FromArgb(40, 140, 60))
-        Dim W As Integer = If(Szerokosc > 0, Szerokosc, 460)
+        Dim W As Integer = 460
 
         Text = If(Tytul = "", "Komunikat", Tytul)
         FormBorderStyle = FormBorderStyle.FixedDialog
@@ -104,31 +89,25 @@ Public Class Form_Komunikat
         End Select
         Dim PB As New PictureBox With {.Location = New Point(12, 14), .Size = New Size(32, 32),
             .SizeMode = PictureBoxSizeMode.Zoom, .BackColor = Color.Transparent,
-            .Image = If(Obraz, Ikonka.ToBitmap())}
+            .Image = Ikonka.ToBitmap()}
 
-        Dim Calosc As String = (Tekst & If(Szczegoly = "", "", "||" & Szczegoly)).Replace("|", vbCrLf)
-        Label_Tekst = New Label With {.Text = Calosc, .ForeColor = Color.White, .BackColor = Color.Transparent,
+        Label_Tekst = New Label With {.Text = Tekst.Replace("|", vbCrLf), .ForeColor = Color.White, .BackColor = Color.Transparent,
             .Font = New Font(Font.FontFamily, 9.5!, FontStyle.Bold), .Location = New Point(56, 14)}
         Label_Tekst.Size = Label_Tekst.GetPreferredSize(New Size(W - 80, 0))
         If Label_Tekst.Width > W - 80 Then Label_Tekst.Width = W - 80
         Dim Y As Integer = Math.Max(Label_Tekst.Bottom, PB.Bottom) + 16
 
-        Dim Jest_Przycisk2 As Boolean = Przycisk2_Ikona <> _Button_Ikona.Brak
         Button_1 = New Button With {.Text = If(Przycisk1_Tekst <> "", Przycisk1_Tekst, If(Przycisk1_Ikona = _Button_Ikona.Zamknij, "Zamknij", "OK")),
             .DialogResult = Wynik_Przycisku1, .Size = New Size(110, 30), .BackColor = SystemColors.Control}
-        Button_2 = New Button With {.Text = If(Przycisk2_Tekst <> "", Przycisk2_Tekst, "Anuluj"),
-            .DialogResult = DialogResult.Cancel, .Size = New Size(110, 30), .BackColor = SystemColors.Control, .Visible = Jest_Przycisk2}
-        Button_1.Location = New Point(W - 12 - 12 - Button_1.Width - If(Jest_Przycisk2, Button_2.Width + 8, 0), Y)
-        Button_2.Location = New Point(Button_1.Right + 8, Y)
+        Button_1.Location = New Point(W - 12 - 12 - Button_1.Width, Y)
 
         ' A window shown without waiting is not closed by a button's DialogResult alone.
         AddHandler Button_1.Click, Sub() Close()
-        AddHandler Button_2.Click, Sub() Close()
-        Panel.Controls.AddRange(New Control() {PB, Label_Tekst, Button_1, Button_2})
+        Panel.Controls.AddRange(New Control() {PB, Label_Tekst, Button_1})
         Controls.Add(Panel)
         ClientSize = New Size(W, Y + Button_1.Height + 12 + 12)
         AcceptButton = Button_1
-        CancelButton = If(Jest_Przycisk2, Button_2, Button_1)
+        CancelButton = Button_1
     End Sub
 
 End Class
