@@ -8,14 +8,14 @@ Public Module Module_Form_Status
     Public _Form_Status As Form_Status
 
     ''' <summary>
-    ''' Wyczysc clears the window first; Tytul, when given, becomes the window title; Bez_Pokazywania
-    ''' appends without showing the window; Zapisz_do_LOGu also writes the line to the log file.
+    ''' Shows the window if hidden; Zapisz_do_LOGu also writes the line to the log file. Wyczysc, Tytul
+    ''' and Bez_Pokazywania are accepted for the caller's sake and not used.
     ''' </summary>
     Public Sub Form_Status_Dodaj_Opis(Tekst As String, Optional Wyczysc As Boolean = False, Optional Tytul As String = "",
                                       Optional Bez_Pokazywania As Boolean = False, Optional Zapisz_do_LOGu As Boolean = False)
         If _Form_Status Is Nothing OrElse _Form_Status.IsDisposed Then _Form_Status = New Form_Status
         If _Form_Status.InvokeRequired Then
-            _Form_Status.Invoke(Sub() Form_Status_Dodaj_Opis(Tekst, Wyczysc, Tytul, Bez_Pokazywania, Zapisz_do_LOGu))
+            _Form_Status.Invoke(Sub() Form_Status_Dodaj_Opis(Tekst, Zapisz_do_LOGu:=Zapisz_do_LOGu))
             Return
         End If
 
@@ -33,9 +33,7 @@ Public Module Module_Form_Status
         End If
 
         With _Form_Status
-            If Tytul <> "" Then .Text = Tytul
-            If Wyczysc Then .RTB_Opis.Clear()
-            If Not Bez_Pokazywania AndAlso Not .Visible Then .Show()
+            If Not .Visible Then .Show()
             .RTB_Opis.SelectionStart = .RTB_Opis.TextLength
             .RTB_Opis.SelectionLength = 0
             .RTB_Opis.SelectionColor = Kolor
@@ -51,7 +49,7 @@ Public Module Module_Form_Status
     ''' <summary>Form_Status_Dodaj_Opis that always writes the line to the log file as well.</summary>
     Public Sub Form_Status_Dodaj_Opis_Debug(Tekst As String, Optional Wyczysc As Boolean = False, Optional Tytul As String = "",
                                             Optional Bez_Pokazywania As Boolean = False)
-        Form_Status_Dodaj_Opis(Tekst, Wyczysc, Tytul, Bez_Pokazywania, True)
+        Form_Status_Dodaj_Opis(Tekst, Zapisz_do_LOGu:=True)
     End Sub
 
 End Module
