@@ -4,8 +4,7 @@ Public Module JK_Funkcje_Graficzne
 
     ''' <summary>
     ''' Sets the image and text of the form's status label; nothing happens when the form is not a
-    ''' Form_Pusta. Dopisz_do_Statusu also appends the text to the status window; DoEvents lets the
-    ''' window repaint at once during a long run.
+    ''' Form_Pusta. Dopisz_do_Statusu and DoEvents are accepted for the caller's sake and not used.
     ''' </summary>
     Public Sub TSL_Status_Ustaw_IkoneTekst(Forma As Form, Obraz As Image, Tekst As String,
                                            Optional Dopisz_do_Statusu As Boolean = False, Optional DoEvents As Boolean = False)
@@ -14,8 +13,6 @@ Public Module JK_Funkcje_Graficzne
         F.TSL_Status.Image = Obraz
         F.TSL_Status.Text = Tekst
         F.SS_Dolny.Refresh()
-        If Dopisz_do_Statusu Then Form_Status_Dodaj_Opis(Tekst)
-        If DoEvents Then Application.DoEvents()
     End Sub
 
     ''' <summary>Shows the progress window, without waiting, centred over the form and kept above it.</summary>
