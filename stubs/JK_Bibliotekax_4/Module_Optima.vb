@@ -81,7 +81,6 @@ Public Module Module_Optima
                 Element.Ilosc = Pozycja.Ilosc
                 Element.Cena0WD = Pozycja.CenaWWD
                 Element.Opis = Pozycja.Opis
-                If Debug Then Form_Status_Dodaj_Opis_Debug("#S     Pozycja: " & Pozycja.KodTowaru & " " & Pozycja.Ilosc & " x " & Pozycja.CenaWWD)
                 If Not JK_OPT_Dodaj_Atrybuty_Do_Obiektu_HA(Element, JK_OPT_Dodaj_Atrybut_Do_Obiektu_HA_Enum_TypObiektu.Pozycja, Dziel_Dlugie, Pozycja.Atrybuty, Forma, Komunikat_Bledu) Then Wynik = False
             Catch ex As Exception
                 Zglos_Blad("Błąd dodania pozycji " & Pozycja.KodTowaru, ex, Komunikat_Bledu)
