@@ -503,7 +503,7 @@ Public Class Form1
 
                                         _DokumentHA.Typ_NB = Wartosci_w_arkuszu_są_wartościami
 
-                                        x_Nr_Zlec = Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai)
+                                        x_Nr_Zlec = (Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai) & "").ToString.Trim
 
                                     End If
                                 End If

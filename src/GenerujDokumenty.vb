@@ -180,6 +180,7 @@ Public Module GenerujDokumenty
     ''' </summary>
     Public Function Generuj_Dokumenty(Optional Forma_Wolajaca As Form_Pusta = Nothing) As Boolean
         Dim Wynik As Boolean = False
+        Dim Zapis_Potwierdzen_Rozpoczety As Boolean = False
 
         ' Cleared on every run so numbers from an earlier import are not written again.
         Lista_Potwierdzen_Importu_Zlecen = New Dictionary(Of String, String)
@@ -363,6 +364,7 @@ Public Module GenerujDokumenty
                 Try : Wylogowanie(Nothing, False) : Catch ex As Exception : End Try
 
                 ' Runs after logout and uses only the numbers of documents whose Save succeeded.
+                Zapis_Potwierdzen_Rozpoczety = True
                 Zapisz_Potwierdzenia_Importu_Zlecen()
 
                 Form_Status_Dodaj_Opis("#ZKoniec importu.", False, "", False, False)
@@ -379,6 +381,8 @@ Public Module GenerujDokumenty
 
         Catch ex As Exception
             _Bledy_Obsluga_Komunikatow_Catch("#CBłąd!", ex, _Tlo.Czerwony, _Ikona.Uwaga)
+            ' The numbers of the documents saved before the error still go to the sheet.
+            If Zapis_Potwierdzen_Rozpoczety = False Then Zapisz_Potwierdzenia_Importu_Zlecen()
         End Try
 
         'Zamknięcie połączenia z Optimą

@@ -14,33 +14,48 @@ Public Class Testy_Excel
                                  End Sub).Skip(1).ToList
     End Function
 
+    ''' <summary>
+    ''' A workbook whose first sheet is "Inne" and whose second, "Zamowienia klienta", holds the headers in row 3 and from row 4
+    ''' the rows: order, import flag, item, pieces, price and, where given, currency (else PLN); numbers as numbers.
+    ''' </summary>
+    Private Shared Function Skoroszyt_Zamowien(ParamArray Wiersze As Object()()) As String
+        Dim Plik = Path.Combine(Path.GetTempPath(), "jk_" & Guid.NewGuid.ToString("N") & ".xlsx")
+        Using Skoroszyt As New XLWorkbook
+            Skoroszyt.AddWorksheet("Inne").Cell(1, 1).Value = "bez zmian"
+            Dim Dane = Skoroszyt.AddWorksheet("Zamowienia klienta")
+            Dane.Cell(1, 1).Value = "MAIN CALCULATOR SHEET"
+            For k = 0 To Naglowki.Length - 1
+                Dane.Cell(3, k + 1).Value = Naglowki(k)
+            Next
+            For r = 0 To Wiersze.Length - 1
+                Dim W = Dane.Row(4 + r)
+                W.Cell(4).Value = CStr(Wiersze(r)(0))
+                If Wiersze(r)(1) IsNot Nothing Then W.Cell(1).Value = CDbl(Wiersze(r)(1))
+                W.Cell(2).Value = New Date(2026, 12, 1) : W.Cell(3).Value = New Date(2026, 12, 20)
+                W.Cell(5).Value = "KLIENT1" : W.Cell(6).Value = "KLIENT1" : W.Cell(7).Value = If(Wiersze(r).Length > 5, CStr(Wiersze(r)(5)), "PLN")
+                W.Cell(8).Value = CStr(Wiersze(r)(2)) : W.Cell(9).Value = CDbl(Wiersze(r)(3)) : W.Cell(10).Value = CDbl(Wiersze(r)(4))
+                W.Cell(13).Value = 5.25
+            Next
+            Skoroszyt.SaveAs(Plik)
+        End Using
+        Return Plik
+    End Function
+
+    ''' <summary>The Nr RO column of the rows from row 4 on, as the saved workbook holds them.</summary>
+    Private Shared Function Numery_RO(Plik As String, Wierszy As Integer) As String()
+        Using Skoroszyt As New XLWorkbook(Plik)
+            Return Enumerable.Range(4, Wierszy).Select(Function(r) Skoroszyt.Worksheet("Zamowienia klienta").Cell(r, 25).GetString).ToArray
+        End Using
+    End Function
+
     <Fact>
     Public Sub Zamowienia_Z_Arkusza_Skoroszytu_Zapisane_Z_Numerami_RO()
         W_Programie(Sub(Program)
                         Zaladuj_Baze()
                         JK_Rejestry.Rejestr_Zapisz("Zakres wierszy zawierający dane", "A4:DA9")
-                        Dim Plik = Path.Combine(Path.GetTempPath(), "jk_" & Guid.NewGuid.ToString("N") & ".xlsx")
-                        Using Skoroszyt As New XLWorkbook
-                            Skoroszyt.AddWorksheet("Inne").Cell(1, 1).Value = "bez zmian"
-                            Dim Dane = Skoroszyt.AddWorksheet("Zamowienia klienta")
-                            Dane.Cell(1, 1).Value = "MAIN CALCULATOR SHEET"
-                            For k = 0 To Naglowki.Length - 1
-                                Dane.Cell(3, k + 1).Value = Naglowki(k)
-                            Next
-                            ' Order, import flag, item, pieces and price, numbers as numbers; row 6 is not to be imported.
-                            Dim Wiersze = {({"ZAM/001", 1, "TOWAR1", 2, 10.125}), ({"ZAM/001", 1, "99999BW", 3, 0}), ({"ZAM/005", Nothing, "TOWAR1", 1, 1}),
-                                           ({"ZAM/002", 1, "TOWAR1", 1, 7}), ({"ZAM/003", 1, "TOWAR1", 1, 1})}
-                            For r = 0 To Wiersze.Length - 1
-                                Dim W = Dane.Row(4 + r)
-                                W.Cell(4).Value = CStr(Wiersze(r)(0))
-                                If Wiersze(r)(1) IsNot Nothing Then W.Cell(1).Value = CDbl(Wiersze(r)(1))
-                                W.Cell(2).Value = New Date(2026, 12, 1) : W.Cell(3).Value = New Date(2026, 12, 20)
-                                W.Cell(5).Value = "KLIENT1" : W.Cell(6).Value = "KLIENT1" : W.Cell(7).Value = "PLN"
-                                W.Cell(8).Value = CStr(Wiersze(r)(2)) : W.Cell(9).Value = CDbl(Wiersze(r)(3)) : W.Cell(10).Value = CDbl(Wiersze(r)(4))
-                                W.Cell(13).Value = 5.25
-                            Next
-                            Skoroszyt.SaveAs(Plik)
-                        End Using
+                        ' Row 6 is not to be imported; the first order's number has spaces around it.
+                        Dim Plik = Skoroszyt_Zamowien({" ZAM/001 ", 1, "TOWAR1", 2, 10.125}, {" ZAM/001 ", 1, "99999BW", 3, 0}, {"ZAM/005", Nothing, "TOWAR1", 1, 1},
+                                                      {"ZAM/002", 1, "TOWAR1", 1, 7}, {"ZAM/003", 1, "TOWAR1", 1, 1})
 
                         Assert.Empty(Otworz(Program, Plik))
                         Assert.Equal({"Inne$", "'Zamowienia klienta$'"}, Program.ComboBox_Arkusz.Items.Cast(Of DataRowView).Select(Function(r) CStr(r("TABLE_NAME"))))
@@ -49,7 +64,7 @@ Public Class Testy_Excel
 
                         ' Rows grouped by order, prices rounded half away from zero; a finish-machined code takes the machined price.
                         Dim Dokumenty = GenerujDokumenty._DokumentyHA.Dokumenty_HA
-                        Assert.Equal({"ZAM/001", "ZAM/002", "ZAM/003"}, Dokumenty.Select(Function(d) CStr(d.Numer_Pelny)))
+                        Assert.Equal({" ZAM/001 ", "ZAM/002", "ZAM/003"}, Dokumenty.Select(Function(d) CStr(d.Numer_Pelny)))
                         Assert.Equal({"TOWAR1 2 10,13", "99999BW 3 5,25"}, Dokumenty(0).Pozycje.Select(Function(p) p.KodTowaru & " " & p.Ilosc & " " & p.CenaWWD))
                         Assert.Equal(New Date(2026, 12, 20), Dokumenty(0).Data_Operacji)
                         Assert.True(Program.Button_Zapisz.Enabled)
@@ -57,8 +72,8 @@ Public Class Testy_Excel
                         Z_Oknami(Of Form_Komunikat)(Sub() Program.Button_Zapisz.PerformClick())
 
                         Assert.Contains("Zapisano zmiany do arkusza.", Status())
+                        Assert.Equal({"RO/1/2026", "RO/1/2026", "", "RO/2/2026", ""}, Numery_RO(Plik, 5))
                         Using Skoroszyt As New XLWorkbook(Plik)
-                            Assert.Equal({"RO/1/2026", "RO/1/2026", "", "RO/2/2026", ""}, Enumerable.Range(4, 5).Select(Function(r) Skoroszyt.Worksheet("Zamowienia klienta").Cell(r, 25).GetString))
                             Assert.Equal(1, Skoroszyt.Worksheet("Inne").CellsUsed.Count)
                         End Using
 
@@ -66,6 +81,15 @@ Public Class Testy_Excel
                         Program.Button_Zapisz.Enabled = True
                         Program.Button_Zapisz.PerformClick()
                         Assert.Contains("Błąd otwarcia arkusza do zapisu!", Status())
+
+                        ' The second order's currency is unknown: the import stops there, and the first order's number still goes to the sheet.
+                        Zaladuj_Baze()
+                        Plik = Skoroszyt_Zamowien({"ZAM/010", 1, "TOWAR1", 1, 1}, {"ZAM/011", 1, "TOWAR1", 1, 1, "XYZ"})
+                        Otworz(Program, Plik)
+                        Program.ComboBox_Arkusz.SelectedIndex = 1
+                        Z_Oknami(Of Form_Komunikat)(Sub() Program.Button_WczytajArkusz.PerformClick())
+                        Z_Oknami(Of Form_Komunikat)(Sub() Program.Button_Zapisz.PerformClick())
+                        Assert.Equal({"RO/1/2026", ""}, Numery_RO(Plik, 2))
                     End Sub)
     End Sub
 
