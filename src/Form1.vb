@@ -241,6 +241,8 @@ Public Class Form1
                     ' names. That is why the header row is read separately and its texts are
                     ' applied to the data columns.
                     connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties='Excel 12.0;HDR=No';"
+                    ' A connection left open by an earlier file is closed, so that file is released.
+                    If excelConnection IsNot Nothing Then excelConnection.Close()
                     excelConnection = New OleDbConnection(connectionString)
                     excelConnection.Open()
 
@@ -249,6 +251,8 @@ Public Class Form1
                     JK_Progres_Ukryj(JK_Progres)
 
                     JK_Komunikat(_Tlo._Tlo_Czerwone, _Ikona.Blad, "Błąd", ex.Message, "", _Button_Ikona.Blad, "", _Button_Ikona.Brak, True)
+                    ' The unopened connection is not used: the outer handler ends the load.
+                    Throw
 
                 End Try
 

@@ -394,7 +394,7 @@ Public Module GenerujDokumenty
 
     ''' <summary>
     ''' Wraps a hidden Excel instance; Save_And_Close_ExcelFile or SaveAs_And_Close_ExcelFile ends
-    ''' it on success.
+    ''' it, whether the save succeeds or fails.
     ''' </summary>
     Public Class JK_ExcelApp_Class
         Public xlapp As Microsoft.Office.Interop.Excel.Application
@@ -422,6 +422,7 @@ Public Module GenerujDokumenty
             Catch ex As Exception
 
                 _Bledy_Obsluga_Komunikatow_Catch("#CBłąd! (JK_ExcelApp.OpenSheet) ", ex, _Tlo.Czerwony, _Ikona.Uwaga)
+                If xlapp IsNot Nothing Then xlapp.Quit()
 
                 Return False
 
@@ -464,6 +465,8 @@ Public Module GenerujDokumenty
             Catch ex As Exception
 
                 _Bledy_Obsluga_Komunikatow_Catch("#CBłąd! (JK_ExcelApp.saveAs_And_Close_ExcelFile) ", ex, _Tlo.Czerwony, _Ikona.Uwaga)
+                xlbook.Close()
+                xlapp.Quit()
 
                 Return False
 
@@ -491,6 +494,8 @@ Public Module GenerujDokumenty
             Catch ex As Exception
 
                 _Bledy_Obsluga_Komunikatow_Catch("#CBłąd! (JK_ExcelApp.save_And_Close_ExcelFile) ", ex, _Tlo.Czerwony, _Ikona.Uwaga)
+                xlbook.Close()
+                xlapp.Quit()
                 Return False
 
             End Try
