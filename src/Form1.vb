@@ -1,10 +1,6 @@
 Imports JK_Bibliotekax_4
 Imports System.Data.OleDb
-Imports ICDNBase
-Imports ChilkatDotNet45.CkDateTime
 Imports JK_Bibliotekax_4.JKDGV_Class
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.TextBox
-Imports ICDNHlmn.HAGTW_Half
 
 Public Class Form1
     Public excelConnection As OleDbConnection
