@@ -182,9 +182,9 @@ Public Class Form1
 
         If _Google_Sheets_OAuth2_Token_Class.Wynik = True Then
 
-            Dim _Tablea As DataTable = JK_Google.Sheets_ReadaSingleRange(_Google_Sheets_OAuth2_Token_Class)
+            Dim _Tabela As DataTable = JK_Google.Sheets_ReadaSingleRange(_Google_Sheets_OAuth2_Token_Class)
 
-            DekodujDane(_Tablea)
+            DekodujDane(_Tabela)
 
             TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_ZIELONA_16x16, "Plik wczytany.")
             Button_Zapisz.Enabled = True
@@ -292,7 +292,7 @@ Public Class Form1
 
         Button_Zapisz.Enabled = False
 
-        Dim x As String = ""
+        Dim Zapytanie_SQL As String = ""
 
         Try
             JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
@@ -305,21 +305,21 @@ Public Class Form1
 
             ' Sheet names from the schema may be wrapped in apostrophes, which are stripped
             ' before the range is appended. Sheet Arkusz1$ with range A3:DA3 gives SELECT *
-            ' FROM [Arkusz1$A3:DA3]. x is declared outside the Try so the handler can show the
-            ' failing query.
-            x = "SELECT  * FROM [" & ComboBox_Arkusz.Text.Trim.Replace("'", "") & Wiersz_z_Nazwami_Kolumn & "] "
-            Dim Qu As New OleDb.OleDbCommand(x, excelConnection)
-            Dim odapterIWD As New OleDb.OleDbDataAdapter(Qu)
+            ' FROM [Arkusz1$A3:DA3]. Zapytanie_SQL is declared outside the Try so the handler can
+            ' show the failing query.
+            Zapytanie_SQL = "SELECT  * FROM [" & ComboBox_Arkusz.Text.Trim.Replace("'", "") & Wiersz_z_Nazwami_Kolumn & "] "
+            Dim Polecenie_Naglowki As New OleDb.OleDbCommand(Zapytanie_SQL, excelConnection)
+            Dim Adapter_Naglowki As New OleDb.OleDbDataAdapter(Polecenie_Naglowki)
 
-            odapterIWD.Fill(_DataTable_Kolumny)
+            Adapter_Naglowki.Fill(_DataTable_Kolumny)
 
             Dim _ExcelDataTable As New DataTable
 
-            x = "SELECT  * FROM [" & ComboBox_Arkusz.Text.Trim.Replace("'", "") & Zakres_Wierszy_z_Danymi & "] "
-            Dim Qu2 As New OleDb.OleDbCommand(x, excelConnection)
-            Dim odapterIWD2 As New OleDb.OleDbDataAdapter(Qu2)
+            Zapytanie_SQL = "SELECT  * FROM [" & ComboBox_Arkusz.Text.Trim.Replace("'", "") & Zakres_Wierszy_z_Danymi & "] "
+            Dim Polecenie_Dane As New OleDb.OleDbCommand(Zapytanie_SQL, excelConnection)
+            Dim Adapter_Dane As New OleDb.OleDbDataAdapter(Polecenie_Dane)
 
-            odapterIWD2.Fill(_ExcelDataTable)
+            Adapter_Dane.Fill(_ExcelDataTable)
 
             For i As Integer = 0 To _DataTable_Kolumny.Columns.Count - 1
                 ' Rows(0) requires the header range to return at least one row.
@@ -337,8 +337,8 @@ Public Class Form1
 
 
             _ExcelDataTable.AcceptChanges()
-            odapterIWD2.Dispose()
-            Qu2.Dispose()
+            Adapter_Dane.Dispose()
+            Polecenie_Dane.Dispose()
 
             ' The workbook connection is closed after one read. Disabling the sheet group
             ' forces the file to be opened again before another sheet can be read.
@@ -347,14 +347,14 @@ Public Class Form1
             GroupBox_XLS.Enabled = False
 
             ' Errors raised while building documents are also caught below and shown together
-            ' with the last query in x.
+            ' with the last query in Zapytanie_SQL.
             DekodujDane(_ExcelDataTable)
 
         Catch ex As Exception
 
             JK_Progres_Ukryj(JK_Progres)
 
-            JK_Komunikat(_Tlo._Tlo_Czerwone, _Ikona.Blad, "Błąd", "Zapytanie SQL:|" & x & "||" & ex.Message, "", _Button_Ikona.Blad, "", _Button_Ikona.Brak, True)
+            JK_Komunikat(_Tlo._Tlo_Czerwone, _Ikona.Blad, "Błąd", "Zapytanie SQL:|" & Zapytanie_SQL & "||" & ex.Message, "", _Button_Ikona.Blad, "", _Button_Ikona.Brak, True)
         End Try
 
     End Sub
@@ -383,7 +383,7 @@ Public Class Form1
         Dim Mapowanie_kolumn_nagłówka_Kod_Nabywcy_Optima As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Kod Nabywcy (OPTIMA)")
         Dim Mapowanie_kolumn_nagłówka_Kod_Odbiorcy_Optima As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Kod Odbiorcy (OPTIMA)")
         Dim Mapowanie_kolumn_nagłówka_Waluta As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Waluta")
-        Dim Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Nr zamowienia klientai")
+        Dim Mapowanie_kolumn_nagłówka_Nr_zamowienia_klienta As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Nr zamowienia klientai")
 
         Dim Mapowanie_kolumn_nagłówka_Uwagi1 As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Uwagi1")
         Dim Mapowanie_kolumn_nagłówka_Uwagi2 As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn nagłówka Uwagi2")
@@ -393,23 +393,23 @@ Public Class Form1
         Dim Mapowanie_kolumn_pozycji_Cena As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn pozycji Cena")
         Dim Mapowanie_kolumn_pozycji_Ilość As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn pozycji Ilość")
 
-        Dim Kody_Optima_Marowe_ilości_od_wagi As New List(Of String)
+        Dim Kody_Optima_liczone_od_wagi As New List(Of String)
         ' Codes are split on "^" and upper-cased in the loop below. The item code is also
         ' upper-cased before lookup, so matching ignores case but not surrounding spaces.
-        Kody_Optima_Marowe_ilości_od_wagi.AddRange(JK_Rejestry.Rejestr_Odczytaj("Kody w Optimie liczone od wagi <kod1^kod2^kod3^...>").ToString.Split("^"))
+        Kody_Optima_liczone_od_wagi.AddRange(JK_Rejestry.Rejestr_Odczytaj("Kody w Optimie liczone od wagi <kod1^kod2^kod3^...>").ToString.Split("^"))
         Dim Mapowanie_kolumn_pozycji_Ilosc_Kod_Total_KG As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn pozycji Total KG")
         Dim Mapowanie_kolumn_pozycji_Cena_Kod_TOTAL_PRICE_KG As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn pozycji TOTAL PRICE / KG")
 
-        For i As Integer = 0 To Kody_Optima_Marowe_ilości_od_wagi.Count - 1
-            Kody_Optima_Marowe_ilości_od_wagi(i) = Kody_Optima_Marowe_ilości_od_wagi(i).ToUpper
+        For i As Integer = 0 To Kody_Optima_liczone_od_wagi.Count - 1
+            Kody_Optima_liczone_od_wagi(i) = Kody_Optima_liczone_od_wagi(i).ToUpper
         Next
 
-        Dim Kody_Optima_Marowe_ilości_od_wagi_po_obrobce As New List(Of String)
-        Kody_Optima_Marowe_ilości_od_wagi_po_obrobce.AddRange(JK_Rejestry.Rejestr_Odczytaj("Kody w Optimie liczone od wagi po obróbce <kod1^kod2^kod3^...>").ToString.Split("^"))
+        Dim Kody_Optima_liczone_od_wagi_po_obrobce As New List(Of String)
+        Kody_Optima_liczone_od_wagi_po_obrobce.AddRange(JK_Rejestry.Rejestr_Odczytaj("Kody w Optimie liczone od wagi po obróbce <kod1^kod2^kod3^...>").ToString.Split("^"))
         Dim Mapowanie_kolumn_pozycji_Cena_Kod_Total_price_for_1_pcs_finish_machined As String = JK_Rejestry.Rejestr_Odczytaj("Mapowanie kolumn pozycji Total price for 1 pcs finish machined")
 
-        For i As Integer = 0 To Kody_Optima_Marowe_ilości_od_wagi_po_obrobce.Count - 1
-            Kody_Optima_Marowe_ilości_od_wagi_po_obrobce(i) = Kody_Optima_Marowe_ilości_od_wagi_po_obrobce(i).ToUpper
+        For i As Integer = 0 To Kody_Optima_liczone_od_wagi_po_obrobce.Count - 1
+            Kody_Optima_liczone_od_wagi_po_obrobce(i) = Kody_Optima_liczone_od_wagi_po_obrobce(i).ToUpper
         Next
 
         ' Only the exact text "Brutto" selects gross values; any other setting gives net.
@@ -469,7 +469,7 @@ Public Class Form1
                     ' that stops the whole load.
                     If Wiersz.Item(Mapowanie_kolumn_nagłówka_Czy_importować_wiersz) = 1 Then
 
-                        If Not IsDBNull(Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai)) Then
+                        If Not IsDBNull(Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klienta)) Then
 
                             ' Rows that already hold a value in the RO number column are
                             ' skipped, as are rows without a customer order number (checked
@@ -483,7 +483,7 @@ Public Class Form1
                                     ' starts a new one. Rows of one order must therefore be
                                     ' adjacent: numbers A, A, B, A give three documents, the
                                     ' last being a second document for A.
-                                    If x_Nr_Zlec <> (Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai) & "").ToString.Trim Then
+                                    If x_Nr_Zlec <> (Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klienta) & "").ToString.Trim Then
                                         If x_Nr_Zlec <> "GarlaToGarlaToGarlaTo" Then
                                             _DokumentyHA.AddNew(_DokumentHA)
                                         End If
@@ -499,11 +499,11 @@ Public Class Form1
                                         ' Header fields are taken only from the first row of
                                         ' each order. The same columns on its later rows are
                                         ' ignored.
-                                        _DokumentHA.Numer_Pelny = Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai)
+                                        _DokumentHA.Numer_Pelny = Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klienta)
 
                                         _DokumentHA.Typ_NB = Wartosci_w_arkuszu_są_wartościami
 
-                                        x_Nr_Zlec = (Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klientai) & "").ToString.Trim
+                                        x_Nr_Zlec = (Wiersz.Item(Mapowanie_kolumn_nagłówka_Nr_zamowienia_klienta) & "").ToString.Trim
 
                                     End If
                                 End If
@@ -516,7 +516,7 @@ Public Class Form1
                                 ' total kg. Finish-machined codes take the machined price per
                                 ' piece and the piece count. All other codes use the price per
                                 ' piece and the piece count.
-                                If Kody_Optima_Marowe_ilości_od_wagi.Contains(Wiersz.Item(Mapowanie_kolumn_pozycji_Symbol_towaru_Optima).ToString.ToUpper) Then
+                                If Kody_Optima_liczone_od_wagi.Contains(Wiersz.Item(Mapowanie_kolumn_pozycji_Symbol_towaru_Optima).ToString.ToUpper) Then
                                     ' CDbl parses with the current culture, so the decimal
                                     ' point is turned into a comma first. This reads correctly
                                     ' only where the decimal separator is a comma, e.g. "12.5"
@@ -526,7 +526,7 @@ Public Class Form1
                                     ' becomes 1.13, where banker's rounding would give 1.12.
                                     _PozycjaHA.CenaWWD = Math.Round(CDbl(Wiersz.Item(Mapowanie_kolumn_pozycji_Cena_Kod_TOTAL_PRICE_KG).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
                                     _PozycjaHA.Ilosc = Math.Round(CDbl(Wiersz.Item(Mapowanie_kolumn_pozycji_Ilosc_Kod_Total_KG).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
-                                ElseIf Kody_Optima_Marowe_ilości_od_wagi_po_obrobce.Contains(Wiersz.Item(Mapowanie_kolumn_pozycji_Symbol_towaru_Optima).ToString.ToUpper) Then
+                                ElseIf Kody_Optima_liczone_od_wagi_po_obrobce.Contains(Wiersz.Item(Mapowanie_kolumn_pozycji_Symbol_towaru_Optima).ToString.ToUpper) Then
                                     _PozycjaHA.CenaWWD = Math.Round(CDbl(Wiersz.Item(Mapowanie_kolumn_pozycji_Cena_Kod_Total_price_for_1_pcs_finish_machined).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
                                     _PozycjaHA.Ilosc = Math.Round(CDbl(Wiersz.Item(Mapowanie_kolumn_pozycji_Ilość).ToString.Replace(".", ",")), 2, MidpointRounding.AwayFromZero)
                                 Else
