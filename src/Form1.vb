@@ -154,7 +154,7 @@ Public Class Form1
             ComboBox_Arkusz.Text = JK_Rejestry.Rejestr_Odczytaj_DopiszJakNieMa("Ostatnio używany arkusz")
         Else
             Button_Zapisz.Enabled = False
-            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania " & "pliku!")
+            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania pliku!")
         End If
     End Sub
 
@@ -191,7 +191,7 @@ Public Class Form1
 
         Else
             Button_Zapisz.Enabled = False
-            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania " & "pliku!")
+            TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.META_CZERWONA_16x16, "Błąd wczytania pliku!")
         End If
 
 
@@ -221,7 +221,7 @@ Public Class Form1
 
         Try
             Button_Zapisz.Enabled = False
-            OpenFileDialog1.Filter = "" & "Excel 2007|*.xlsx|Excel 97-2003|*.xls"
+            OpenFileDialog1.Filter = "Excel 2007|*.xlsx|Excel 97-2003|*.xls"
             OpenFileDialog1.FileName = "*.xlsx"
             OpenFileDialog1.ShowDialog()
             Me.Refresh()
@@ -252,11 +252,7 @@ Public Class Form1
 
                 End Try
 
-                Dim dt As DataTable
-
-                dt = New DataTable
-
-                dt = excelConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
+                Dim dt As DataTable = excelConnection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
 
                 ComboBox_Arkusz.DataSource = dt
                 ComboBox_Arkusz.DisplayMember = "TABLE_NAME"
@@ -264,8 +260,6 @@ Public Class Form1
                 ' outer handler then reports it.
                 ComboBox_Arkusz.SelectedIndex = 0
                 ComboBox_Arkusz.Enabled = True
-
-                GroupBox_XLS.Enabled = True
 
 
                 Wczytaj_plik_XLS = True
