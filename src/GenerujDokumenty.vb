@@ -109,15 +109,15 @@ Public Module GenerujDokumenty
                 ' at most one number is written per row.
                 For i_wiersz = 1 To ExcelApp.xlcell.Rows.Count
 
-                    For Each zamowieinie In Lista_Potwierdzen_Importu_Zlecen
+                    For Each zamowienie In Lista_Potwierdzen_Importu_Zlecen
                         Dim zamowienie_txt = ExcelApp.xlcell.Cells.Item(i_wiersz, i_kolumna).text
 
-                        If zamowienie_txt = zamowieinie.Key Then
+                        If zamowienie_txt = zamowienie.Key Then
 
-                            Form_Status_Dodaj_Opis("Zapisuję numer RO: " & zamowieinie.Value, False, "", False, False)
-                            TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.STOPY_16x16, "Zapisuję numer RO: " & zamowieinie.Value, False, False)
+                            Form_Status_Dodaj_Opis("Zapisuję numer RO: " & zamowienie.Value, False, "", False, False)
+                            TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.STOPY_16x16, "Zapisuję numer RO: " & zamowienie.Value, False, False)
 
-                            ExcelApp.xlcell.Cells(i_wiersz, i_kolumna_Nr_RO).value = zamowieinie.Value
+                            ExcelApp.xlcell.Cells(i_wiersz, i_kolumna_Nr_RO).value = zamowienie.Value
                             Exit For
                         End If
 
@@ -193,8 +193,8 @@ Public Module GenerujDokumenty
                 'Pobranie opcji
                 Dim _Licznik As Integer = 0
                 Dim Numer_obcy As String = ""
-                Dim flaga_Pierwszy_przebieg As Boolean = True
-                Dim Czy_Zapis As Boolean = Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
+                Dim Czy_Zapisac_Dokument As Boolean = True
+                Dim Czy_Do_Bufora As Boolean = Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
 
                 Dim Kod_Kontrahenta_Jednorazowego As String = Rejestr_Odczytaj("Kod kontrahenta jednorazowego", False).ToString.Trim
                 Dim Zakladaj_wiele_atrybutow As Boolean = Rejestr_Odczytaj("Zakładaj wiele atrybutów dokumentu jeżeli wartość jest dłuższa niż 1024 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
@@ -208,7 +208,7 @@ Public Module GenerujDokumenty
                 ' saved before a document exists.
                 JK_OPT_Sesja = Nothing
 
-                Dim Liczba_Wydan = _DokumentyHA.Dokumenty_HA.Count
+                Dim Liczba_Dokumentow = _DokumentyHA.Dokumenty_HA.Count
                 For Each dokument In _DokumentyHA.Dokumenty_HA
 
                     _Licznik += 1
@@ -218,17 +218,17 @@ Public Module GenerujDokumenty
                     If Numer_obcy <> dokument.Numer_Pelny Then
 
                         'Jesli jest to kolejne WZ to Zapisuje poprzedni dokument
-                        If Not (IsNothing(JK_OPT_Sesja)) And flaga_Pierwszy_przebieg Then
+                        If Not (IsNothing(JK_OPT_Sesja)) And Czy_Zapisac_Dokument Then
 
                             Form_Status_Dodaj_Opis("Zapisuję dokument do bazy...", False, "", False, False)
                             TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.Zapisz_do_Optimy_24x24, "Zapisuję dokument do bazy...", False, False)
                             Application.DoEvents()
 
-                            Faktura.Bufor = IIf(Czy_Zapis, 1, 0)
+                            Faktura.Bufor = IIf(Czy_Do_Bufora, 1, 0)
                             Zapis_Sesji(Faktura)
                             ' Prevents the final save after the loop from saving this document a
                             ' second time when the loop exits through the demo limit.
-                            flaga_Pierwszy_przebieg = False
+                            Czy_Zapisac_Dokument = False
                             Form_Status_Dodaj_Opis("#NZapisano dokument: " & Faktura.NumerPelny, False, "", False, False)
                             TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.ZAPISZ_OK, "Zapisano dokument: " & Faktura.NumerPelny, False, False)
                             Application.DoEvents()
@@ -245,7 +245,7 @@ Public Module GenerujDokumenty
 
                         ' Each new document starts as savable; a failed position addition clears
                         ' this.
-                        flaga_Pierwszy_przebieg = True
+                        Czy_Zapisac_Dokument = True
                         JK_Redukuj_Pamiec()
                         Numer_obcy = dokument.Numer_Pelny
 
@@ -255,8 +255,8 @@ Public Module GenerujDokumenty
                         Faktury = JK_OPT_Sesja.CreateObject("CDN.DokumentyHaMag", Nothing)
                         Faktura = Faktury.AddNew()
 
-                        Form_Status_Dodaj_Opis("(" & _Licznik & " z " & Liczba_Wydan & ") Zakładam dokument do zlecenia: " & dokument.Numer_Pelny & "...", False, "", False, False)
-                        TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.STOPY_16x16, "(" & _Licznik & " z " & Liczba_Wydan & ") Zakładam dokument do zlecenia: " & vbNewLine & dokument.Numer_Pelny, False, False)
+                        Form_Status_Dodaj_Opis("(" & _Licznik & " z " & Liczba_Dokumentow & ") Zakładam dokument do zlecenia: " & dokument.Numer_Pelny & "...", False, "", False, False)
+                        TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.STOPY_16x16, "(" & _Licznik & " z " & Liczba_Dokumentow & ") Zakładam dokument do zlecenia: " & vbNewLine & dokument.Numer_Pelny, False, False)
 
                         Faktura.Rodzaj = 308000
                         Faktura.TypDokumentu = 308 'zlecenie sprzedaży
@@ -343,7 +343,7 @@ Public Module GenerujDokumenty
                     If DodanoPozycje = False Then
                         'Wystąpiły błędy przy pobieraniu danych
 
-                        flaga_Pierwszy_przebieg = False
+                        Czy_Zapisac_Dokument = False
 
                     End If
 
@@ -353,9 +353,9 @@ Public Module GenerujDokumenty
                 Next
 
                 'Zapisanie ostatniego dokumentu (jeżeli zostanie przerwana pętla)
-                If Not (IsNothing(JK_OPT_Sesja)) And flaga_Pierwszy_przebieg Then
+                If Not (IsNothing(JK_OPT_Sesja)) And Czy_Zapisac_Dokument Then
                     Form_Status_Dodaj_Opis_Debug("Zapisuję dokument do bazy...", False, "", False)
-                    Faktura.Bufor = IIf(Czy_Zapis, 1, 0)
+                    Faktura.Bufor = IIf(Czy_Do_Bufora, 1, 0)
                     Zapis_Sesji(Faktura)
                     Form_Status_Dodaj_Opis("#NZapisano dokument " & Faktura.NumerPelny, False, "", False, False)
                 End If
