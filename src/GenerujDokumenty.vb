@@ -43,7 +43,7 @@ Public Module GenerujDokumenty
     Private Sub Zapisz_Potwierdzenia_Importu_Zlecen()
 
         Form_Status_Dodaj_Opis("#SZapis do arkusza...", False, "", False, False)
-        TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.ZAPISZ_OK_16x16, "Zapis do arkusza...", False, False)
+        TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.ZAPISZ_OK_16x16, "Zapis do arkusza...", False, False)
 
         If JK_Google.Otwarto_Z_Google = False Then
 
@@ -81,7 +81,6 @@ Public Module GenerujDokumenty
                 ExcelApp.xlcell = ExcelApp.xlapp.ActiveSheet.Range(Nr_Kolumna).Columns
                 Dim i_kolumna As Integer = 1
                 For i_kolumna = 1 To ExcelApp.xlcell.Count
-                    Dim txt = ExcelApp.xlcell.Cells.Item(i_kolumna).Text
                     If ExcelApp.xlcell.Cells.Item(i_kolumna).Text = Kolumna Then
                         Exit For
                     End If
@@ -92,7 +91,6 @@ Public Module GenerujDokumenty
                 ExcelApp.xlcell = ExcelApp.xlapp.ActiveSheet.Range(Nr_Kolumna).Columns
                 Dim i_kolumna_Nr_RO As Integer = 1
                 For i_kolumna_Nr_RO = 1 To ExcelApp.xlcell.Count
-                    Dim txt = ExcelApp.xlcell.Cells.Item(i_kolumna_Nr_RO).Text
                     If ExcelApp.xlcell.Cells.Item(i_kolumna_Nr_RO).Text = Nr_Kolumna_Nr_RO Then
                         Exit For
                     End If
@@ -115,7 +113,7 @@ Public Module GenerujDokumenty
                         If zamowienie_txt = zamowienie.Key Then
 
                             Form_Status_Dodaj_Opis("Zapisuję numer RO: " & zamowienie.Value, False, "", False, False)
-                            TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.STOPY_16x16, "Zapisuję numer RO: " & zamowienie.Value, False, False)
+                            TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.STOPY_16x16, "Zapisuję numer RO: " & zamowienie.Value, False, False)
 
                             ExcelApp.xlcell.Cells(i_wiersz, i_kolumna_Nr_RO).value = zamowienie.Value
                             Exit For
@@ -128,18 +126,18 @@ Public Module GenerujDokumenty
 
                 If ExcelApp.Save_And_Close_ExcelFile = False Then
                     Form_Status_Dodaj_Opis("#CBłąd zapisu do arkusza!", False, "", False, False)
-                    TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.META_CZERWONA_16x16, "Błąd zapisu do arkusza!", False, False)
+                    TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.META_CZERWONA_16x16, "Błąd zapisu do arkusza!", False, False)
                 Else
 
                     Form_Status_Dodaj_Opis("#ZZapisano zmiany do arkusza.", False, "", False, False)
-                    TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.META_ZIELONA_16x16, "Zapisano zmiany do arkusza.", False, False)
+                    TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.META_ZIELONA_16x16, "Zapisano zmiany do arkusza.", False, False)
 
                 End If
 
 
             Else
                 Form_Status_Dodaj_Opis("#CBłąd otwarcia arkusza do zapisu!", False, "", False, False)
-                TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.Resources.META_CZERWONA_16x16, "Błąd otwarcia arkusza do zapisu!", False, False)
+                TSL_Status_Ustaw_IkoneTekst(Form1, My.Resources.META_CZERWONA_16x16, "Błąd otwarcia arkusza do zapisu!", False, False)
             End If
 
 
@@ -221,7 +219,7 @@ Public Module GenerujDokumenty
                         If Not (IsNothing(JK_OPT_Sesja)) And Czy_Zapisac_Dokument Then
 
                             Form_Status_Dodaj_Opis("Zapisuję dokument do bazy...", False, "", False, False)
-                            TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.Zapisz_do_Optimy_24x24, "Zapisuję dokument do bazy...", False, False)
+                            TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Zapisz_do_Optimy_24x24, "Zapisuję dokument do bazy...", False, False)
                             Application.DoEvents()
 
                             Faktura.Bufor = IIf(Czy_Do_Bufora, 1, 0)
@@ -230,7 +228,7 @@ Public Module GenerujDokumenty
                             ' second time when the loop exits through the demo limit.
                             Czy_Zapisac_Dokument = False
                             Form_Status_Dodaj_Opis("#NZapisano dokument: " & Faktura.NumerPelny, False, "", False, False)
-                            TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.ZAPISZ_OK, "Zapisano dokument: " & Faktura.NumerPelny, False, False)
+                            TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.ZAPISZ_OK, "Zapisano dokument: " & Faktura.NumerPelny, False, False)
                             Application.DoEvents()
                         End If
 
@@ -256,7 +254,7 @@ Public Module GenerujDokumenty
                         Faktura = Faktury.AddNew()
 
                         Form_Status_Dodaj_Opis("(" & _Licznik & " z " & Liczba_Dokumentow & ") Zakładam dokument do zlecenia: " & dokument.Numer_Pelny & "...", False, "", False, False)
-                        TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.STOPY_16x16, "(" & _Licznik & " z " & Liczba_Dokumentow & ") Zakładam dokument do zlecenia: " & vbNewLine & dokument.Numer_Pelny, False, False)
+                        TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.STOPY_16x16, "(" & _Licznik & " z " & Liczba_Dokumentow & ") Zakładam dokument do zlecenia: " & vbNewLine & dokument.Numer_Pelny, False, False)
 
                         Faktura.Rodzaj = 308000
                         Faktura.TypDokumentu = 308 'zlecenie sprzedaży
@@ -347,9 +345,6 @@ Public Module GenerujDokumenty
 
                     End If
 
-                    If dokument.Pozycje.Count = Faktura.Elementy.Count Then
-                    End If
-
                 Next
 
                 'Zapisanie ostatniego dokumentu (jeżeli zostanie przerwana pętla)
@@ -368,14 +363,14 @@ Public Module GenerujDokumenty
                 Zapisz_Potwierdzenia_Importu_Zlecen()
 
                 Form_Status_Dodaj_Opis("#ZKoniec importu.", False, "", False, False)
-                TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.META_ZIELONA_32x32, "Koniec importu.", False, False)
+                TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.META_ZIELONA_32x32, "Koniec importu.", False, False)
                 Application.DoEvents()
 
                 Wynik = True
                 Return Wynik
 
             Else
-                TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.META_CZERWONA_32x32, "Koniec importu (z błędami).", False, False)
+                TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.META_CZERWONA_32x32, "Koniec importu (z błędami).", False, False)
 
             End If
 

@@ -128,13 +128,6 @@ Namespace CDNBase
             Lista.Add(o)
             Return o
         End Function
-
-        ''' <summary>The items added.</summary>
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Lista.Count
-            End Get
-        End Property
     End Class
 
     Friend Module Baza
