@@ -200,29 +200,29 @@ Public Module JK_Google
         'Odczytywanie Kolumn do utworzenia Table
         '--------------------------------------------------------------------------------------------------------------------------------------------
 
-        Dim __DataTable_Wczytane_Json_json As New Chilkat.JsonObject
-        __DataTable_Wczytane_Json_json.Load(jsonStr2)
+        Dim json_Kolumny As New Chilkat.JsonObject
+        json_Kolumny.Load(jsonStr2)
 
         Dim DataTable_Wczytane As New DataTable
 
         ' Only row 0 of the header response is used, so the header range should be a single row.
         ' If the header row is empty or missing, no columns are created.
-        __DataTable_Wczytane_Json_json.I = 0
-        Dim numCars As Integer = __DataTable_Wczytane_Json_json.SizeOfArray("values[i]")
+        json_Kolumny.I = 0
+        Dim numHeaders As Integer = json_Kolumny.SizeOfArray("values[i]")
 
-        For i As Integer = 0 To numCars - 1
+        For i As Integer = 0 To numHeaders - 1
 
-            __DataTable_Wczytane_Json_json.J = i
+            json_Kolumny.J = i
 
             ' The column name is the cell text. A repeated header name makes Columns.Add throw,
             ' which is handled below.
-            Dim __DataColumn As New DataColumn With {.ColumnName = __DataTable_Wczytane_Json_json.StringOf("values[i][j]"),
+            Dim _DataColumn As New DataColumn With {.ColumnName = json_Kolumny.StringOf("values[i][j]"),
                                                  .DataType = System.Type.GetType("System.String")}
             Try
-                DataTable_Wczytane.Columns.Add(__DataColumn)
+                DataTable_Wczytane.Columns.Add(_DataColumn)
             Catch ex As Exception
                 JK_Komunikat(_Tlo.Zielone_Tlo_Biale_Obramowanie, _Ikona.Alert_Ikona, "",
-                       "|Błąd odczytu kolumny " & __DataTable_Wczytane_Json_json.StringOf("values[i][j]") & " z arkusza!||Możliwe, że kolumna jest powielona w arkuszu!||" & ex.Message, "", _Button_Ikona.Zamknij, "", Nothing, True, -1,
+                       "|Błąd odczytu kolumny " & json_Kolumny.StringOf("values[i][j]") & " z arkusza!||Możliwe, że kolumna jest powielona w arkuszu!||" & ex.Message, "", _Button_Ikona.Zamknij, "", Nothing, True, -1,
                        System.Windows.Forms.DialogResult.OK, -1, "", Nothing, Nothing)
                 ' A duplicate header aborts the whole import rather than skipping the column.
                 Return Nothing
@@ -278,17 +278,17 @@ Public Module JK_Google
         '--------------------------------------------------------------------------------------------------------------------------------------------
 
 
-        Dim iii As Integer = 0
+        Dim row As Integer = 0
         Dim numRows As Integer = json_Dane.SizeOfArray("values")
 
         ' Suspends notifications, index maintenance and constraints while rows are added.
         ' EndLoadData restores them.
         DataTable_Wczytane.BeginLoadData()
 
-        While iii < numRows
-            json_Dane.I = iii  'Ustaw na wiersz
+        While row < numRows
+            json_Dane.I = row  'Ustaw na wiersz
 
-            Dim jjj__ As Integer = 0
+            Dim col As Integer = 0
             ' The service omits trailing empty cells, so a row can be shorter than the header. The
             ' cells it does not return stay DBNull. A row wider than the header columns makes the
             ' assignment below throw.
@@ -296,20 +296,20 @@ Public Module JK_Google
 
             Dim _DataRow As DataRow = DataTable_Wczytane.NewRow
 
-            While jjj__ < numCols
+            While col < numCols
 
-                json_Dane.J = jjj__
+                json_Dane.J = col
 
                 ' The cell index is positional, so data column j lands in header column j. The
                 ' header and data ranges must start in the same sheet column.
-                _DataRow(jjj__) = json_Dane.StringOf("values[i][j]")
+                _DataRow(col) = json_Dane.StringOf("values[i][j]")
 
-                jjj__ = jjj__ + 1
+                col = col + 1
             End While
 
             DataTable_Wczytane.Rows.Add(_DataRow)
 
-            iii = iii + 1
+            row = row + 1
         End While
 
         DataTable_Wczytane.EndLoadData()
