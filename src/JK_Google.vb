@@ -157,7 +157,7 @@ Public Module JK_Google
         Dim json2 As New Chilkat.JsonObject
         ' This reads the full token response JSON, not the bare token, so it needs
         ' Wynik_AccessTokenResponse as filled by Sheets_OAuth2_Get_Token.
-        Dim success2 As Boolean = json2.Load(_Sheets_OAuth2_Token.Wynik_AccessTokenResponse)
+        json2.Load(_Sheets_OAuth2_Token.Wynik_AccessTokenResponse)
 
         If (json2.HasMember("access_token") = False) Then
             Debug.WriteLine("No access token found.")
@@ -217,7 +217,7 @@ Public Module JK_Google
             ' The column name is the cell text. A repeated header name makes Columns.Add throw,
             ' which is handled below.
             Dim _DataColumn As New DataColumn With {.ColumnName = json_Kolumny.StringOf("values[i][j]"),
-                                                 .DataType = System.Type.GetType("System.String")}
+                                                 .DataType = GetType(String)}
             Try
                 DataTable_Wczytane.Columns.Add(_DataColumn)
             Catch ex As Exception
@@ -270,9 +270,6 @@ Public Module JK_Google
         Dim json_Dane As New Chilkat.JsonObject
         json_Dane.Load(jsonStr)
 
-        Dim _Info_Range As String = json_Dane.StringOf("range")
-        Dim _Info_majorDimension As String = json_Dane.StringOf("majorDimension")
-
         '--------------------------------------------------------------------------------------------------------------------------------------------
         'Odczytywanie 
         '--------------------------------------------------------------------------------------------------------------------------------------------
@@ -324,7 +321,7 @@ Public Module JK_Google
     Public Sub Update(_Sheets_OAuth2_Token As Sheets_OAuth2_Token_Class)
 
         Dim json As New Chilkat.JsonObject
-        Dim success As Boolean = json.Load(_Sheets_OAuth2_Token.Wynik_AccessTokenResponse)
+        json.Load(_Sheets_OAuth2_Token.Wynik_AccessTokenResponse)
 
         If (json.HasMember("access_token") = False) Then
             Debug.WriteLine("No access token found.")
@@ -393,7 +390,7 @@ Public Module JK_Google
         ' as a number with currency format rather than as text.
         URL_API_PUT_To_GOOGLE_Sheet = "https://sheets.googleapis.com/v4/spreadsheets/{$spreadsheetId}/values/{$range}?valueInputOption=USER_ENTERED"
 
-        Dim async_task As String = http.QuickGetStr(URL_API_PUT_To_GOOGLE_Sheet)
+        http.QuickGetStr(URL_API_PUT_To_GOOGLE_Sheet)
 
         ' The body is the fetched JSON edited in place, so its "range" and "majorDimension" stay
         ' consistent with the range in the URL.
